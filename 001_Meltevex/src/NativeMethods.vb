@@ -23,6 +23,7 @@ Friend Module NativeMethods
     Friend Const MessageMouseMove As Integer = 512
     Friend Const MessageLeftButtonDown As Integer = 513
     Friend Const MessageLeftButtonUp As Integer = 514
+    Friend Const MessageMouseLeave As Integer = 675
     Friend Const SysCommandMoveCaption As Integer = 61458
     Friend Const MessageSysCommand As Integer = 274
     Friend Const MessageClose As Integer = 16
@@ -302,6 +303,18 @@ Friend Module NativeMethods
         Friend Delegate Function MessageHandler(ByRef m As Message) As Boolean
         Private MyHandler As MessageHandler
         Private mDisposed As Boolean
+
+        Friend Sub New(ByVal handle As IntPtr, ByVal handler As MessageHandler)
+            MyHandler = handler
+            AssignHandle(handle)
+        End Sub
+
+        ''' <summary>
+        ''' Each message goes to the handler first and on to the window unless the handler took it.
+        ''' </summary>
+        Protected Overrides Sub WndProc(ByRef m As Message)
+            If Not MyHandler(m) Then MyBase.WndProc(m)
+        End Sub
 
         ''' <summary>
         ''' Only the first call releases the handle, and later calls do nothing. ReleaseHandle

@@ -1395,12 +1395,13 @@ Partial Public NotInheritable Class StickySurface
         EnumerateHooks(belowSurfaces, CType(-1, FormWindowState), False, StickyHook.HookTypes.BottomTopHook, False)
         belowSurfaces.Remove(Me)
 
-        If e.RollupState = RollupSupport.RollupStates.RolledUpState Then
-            deltaHeight = m_appBarSurface.RollupSupport.RolledUpBounds.Height - m_wrappedForm.Height
-            deltaWidth = m_appBarSurface.RollupSupport.RolledUpBounds.Width - m_wrappedForm.Width
-        Else
-            deltaHeight = m_appBarSurface.RollupSupport.RestoredBounds.Height - m_wrappedForm.Height
-            deltaWidth = m_appBarSurface.RollupSupport.RestoredBounds.Width - m_wrappedForm.Width
+        ' The form has already taken its new size, so the change is measured between the two
+        ' bounds that RollupSupport keeps.
+        deltaHeight = m_appBarSurface.RollupSupport.RolledUpBounds.Height - m_appBarSurface.RollupSupport.RestoredBounds.Height
+        deltaWidth = m_appBarSurface.RollupSupport.RolledUpBounds.Width - m_appBarSurface.RollupSupport.RestoredBounds.Width
+        If e.RollupState <> RollupSupport.RollupStates.RolledUpState Then
+            deltaHeight = -deltaHeight
+            deltaWidth = -deltaWidth
         End If
 
         Dim surface As StickySurface
@@ -1409,7 +1410,7 @@ Partial Public NotInheritable Class StickySurface
         If deltaHeight <> 0 Then
             For Each surface In belowSurfaces
                 With surface.m_wrappedForm
-                    .Top = .Top - deltaHeight
+                    .Top = .Top + deltaHeight
                 End With
             Next
         End If
@@ -1417,7 +1418,7 @@ Partial Public NotInheritable Class StickySurface
         If deltaWidth <> 0 Then
             For Each surface In rightSurfaces
                 With surface.m_wrappedForm
-                    .Left = .Left - deltaWidth
+                    .Left = .Left + deltaWidth
                 End With
             Next
         End If
