@@ -16,6 +16,11 @@ Partial Public NotInheritable Class StickySurface
     ''' targets is given, only those surfaces are snapped to.
     ''' </summary>
     Private Sub SnapPosition(ByRef bounds As Rectangle, ByVal mouse As Point, ByVal lastMouse As Point, ByVal targets As ArrayList, ByVal snapX As Boolean, ByVal snapY As Boolean, ByRef snappedX As Boolean, ByRef snappedY As Boolean, ByVal isGroupMove As Boolean, ByVal xSide As SnapSide, ByVal ySide As SnapSide)
+        ' While the form is sized, an axis whose edges stay put is not snapped.
+        If m_moveState = MoveState.Dragging Then
+            snapX = snapX AndAlso xSide <> SnapSide.None
+            snapY = snapY AndAlso ySide <> SnapSide.None
+        End If
         snappedX = snapX AndAlso SnapAxis(bounds, mouse, targets, True, xSide, m_activeXHook)
         snappedY = snapY AndAlso SnapAxis(bounds, mouse, targets, False, ySide, m_activeYHook)
 
