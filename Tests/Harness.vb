@@ -38,8 +38,12 @@ Public MustInherit Class FormTest
         Return form
     End Function
 
-    Protected Shared Sub Click(ByVal control As Control)
-        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, New Object() {EventArgs.Empty})
+    ''' <summary>
+    ''' Raises a control's own event handler, as a click (or a double-click, or the focus leaving)
+    ''' would.
+    ''' </summary>
+    Protected Shared Sub Raise(ByVal control As Control, Optional ByVal handler As String = "OnClick")
+        GetType(Control).GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(control, New Object() {EventArgs.Empty})
         Application.DoEvents()
     End Sub
 

@@ -89,10 +89,10 @@ Public Class SnappingTests
         Dim form As DmoMainForm = Open(Of DmoMainForm)(New Rectangle(100, 100, 300, 360))
         Dim sticky As StickySurface = Surface(form)
 
-        Click(form.chkToggleMaster)
-        Click(form.chkIsSticky)
-        Click(form.chkFastMovement)
-        Click(form.chkRestrictMovement)
+        Raise(form.chkToggleMaster)
+        Raise(form.chkIsSticky)
+        Raise(form.chkFastMovement)
+        Raise(form.chkRestrictMovement)
 
         Assert.False(sticky.IsMasterSurface)
         Assert.False(sticky.IsSticky)

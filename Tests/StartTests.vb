@@ -19,4 +19,18 @@ Public Class StartTests
         Assert.Equal(sticky.UserKey, form.tbUserKey.Text)
         Assert.NotNull(form.btnNewSurface.Image)
     End Sub
+
+    <Fact>
+    Public Sub CreateButtonsOpenBothKindsOfSurface()
+        Dim form As DmoMainForm = Open(Of DmoMainForm)(New Rectangle(100, 100, 300, 360))
+
+        Raise(form.btnNewSurface)
+        Raise(form.btnSecondForm)
+
+        Assert.Equal(4, Surfaces.Count)
+        Assert.IsType(Of DmoMainForm)(Surfaces(2).WrappedForm)
+        Assert.IsType(Of AnotherForm)(Surfaces(3).WrappedForm)
+        Assert.True(Surfaces(3).AppBar.Enabled)
+        Assert.True(Surfaces(3).Rollup.CustomButton)
+    End Sub
 End Class
