@@ -38,6 +38,7 @@ Friend Module NativeMethods
     Friend Const HitTestBorderFlag As Integer = 18
     Friend Const ExStyleFlagMask As Integer = 32768
     Friend Const ExStyleCombinedMask As Integer = 33024
+    Friend Const ExStyleAppWindow As Integer = 262144
     Friend Const ModeNone As Integer = 0
     Friend Const ModeOne As Integer = 1
     Friend Const ModeTwo As Integer = 2

@@ -127,6 +127,28 @@ int SendMessageA(int hwnd, int msg, int wparam, intptr_t lparam)
     return result == NULL ? 0 : (int)*(intptr_t *)mono_object_unbox(result);
 }
 
+/* GWL_EXSTYLE -20 only: the style is Mono's CreateParams.ExStyle, and WS_EX_APPWINDOW 0x40000 is
+ * the form's presence in the taskbar. */
+int GetWindowLongA(int hwnd, int index)
+{
+    MonoObject *ctl = control_from_handle(hwnd);
+    MonoObject *params = (ctl == NULL || index != -20) ? NULL : invoke("System.Windows.Forms.Control:get_CreateParams()", ctl, NULL);
+    MonoObject *style = params == NULL ? NULL : invoke("System.Windows.Forms.CreateParams:get_ExStyle()", params, NULL);
+    return style == NULL ? 0 : *(int *)mono_object_unbox(style);
+}
+
+int SetWindowLongA(int hwnd, int index, int value)
+{
+    int previous = GetWindowLongA(hwnd, index);
+    MonoObject *ctl = control_from_handle(hwnd);
+    MonoClass *form = mono_class_from_name(mono_image_loaded("System.Windows.Forms"), "System.Windows.Forms", "Form");
+    MonoBoolean shown = (value & 0x40000) != 0;
+    if (ctl == NULL || index != -20 || !mono_object_isinst(ctl, form)) return 0;
+    mono_field_set_value(ctl, mono_class_get_field_from_name(form, "show_in_taskbar"), &shown);
+    invoke("System.Windows.Forms.Control:UpdateStyles()", ctl, NULL);
+    return previous;
+}
+
 /* The caption belongs to the window manager here: no window DC, so callers draw nothing. */
 int GetWindowDC(int hwnd)
 {

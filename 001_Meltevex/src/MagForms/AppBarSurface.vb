@@ -57,7 +57,6 @@ Namespace MagForms
         Private Const m_hiddenPixels As Integer = 4
 
         Private m_form As Form
-        Private m_messageHook As NativeMethods.MessageHookWindow
         Private m_rollup As RollupSupport
         Private m_enabled As Boolean
         Private m_dock As DockEdges = DockEdges.Float
@@ -78,14 +77,12 @@ Namespace MagForms
 #End Region
 
         ''' <summary>
-        ''' The message hook is the one that feeds ProcessMessage; it is moved to the form's new
-        ''' window when ShowInTaskBar recreates it.
+        ''' messageHook is the surface's hook, which hands the form's messages to ProcessMessage.
         ''' </summary>
         Friend Sub New(ByVal formToDock As Form, ByVal enabled As Boolean, ByVal autoHide As Boolean, ByVal messageHook As NativeMethods.MessageHookWindow)
             m_form = formToDock
             m_enabled = enabled
             m_autoHide = autoHide
-            m_messageHook = messageHook
             m_rollup = New RollupSupport(formToDock)
             m_dockedSize = formToDock.Size
             m_floatBounds = formToDock.Bounds
@@ -200,19 +197,20 @@ Namespace MagForms
         End Property
 
         ''' <summary>
-        ''' Windows Forms recreates the window for this, so the bar and the message hook move over
-        ''' to the new one.
+        ''' Set through the window's extended style, as the shell reads it.
         ''' </summary>
         Public Property ShowInTaskBar() As Boolean
             Get
                 Return m_form.ShowInTaskbar
             End Get
             Set(ByVal Value As Boolean)
-                If m_form.ShowInTaskbar = Value Then Exit Property
-                Register(False)
-                m_form.ShowInTaskbar = Value
-                m_messageHook.AssignHandle(m_form.Handle)
-                DoDocking(m_form.Bounds, False, Nothing)
+                Dim style As Integer = NativeMethods.GetWindowLong(m_form.Handle.ToInt32(), NativeMethods.OffsetNegative20) 'GWL_EXSTYLE
+                If Value Then
+                    style = style Or NativeMethods.ExStyleAppWindow
+                Else
+                    style = style And Not NativeMethods.ExStyleAppWindow
+                End If
+                NativeMethods.SetWindowLong(m_form.Handle.ToInt32(), NativeMethods.OffsetNegative20, style)
             End Set
         End Property
 #End Region
@@ -288,20 +286,20 @@ Namespace MagForms
         End Sub
 
         ''' <summary>
-        ''' Slides the docked bar out to a thin strip along its edge.
+        ''' Slides the docked bar out over its edge until only a thin strip of it stays on screen.
         ''' </summary>
         Private Sub HideBar()
             Dim strip As Rectangle = m_form.Bounds
             m_dockedBounds = strip
             Select Case m_dock
                 Case DockEdges.Left
-                    strip.Width = m_hiddenPixels
+                    strip.X = strip.Left - strip.Width + m_hiddenPixels
                 Case DockEdges.Right
-                    strip = Rectangle.FromLTRB(strip.Right - m_hiddenPixels, strip.Top, strip.Right, strip.Bottom)
+                    strip.X = strip.Right - m_hiddenPixels
                 Case DockEdges.Top
-                    strip.Height = m_hiddenPixels
+                    strip.Y = strip.Top - strip.Height + m_hiddenPixels
                 Case DockEdges.Bottom
-                    strip = Rectangle.FromLTRB(strip.Left, strip.Bottom - m_hiddenPixels, strip.Right, strip.Bottom)
+                    strip.Y = strip.Bottom - m_hiddenPixels
             End Select
             m_hidden = True
             m_form.Bounds = strip
