@@ -111,6 +111,68 @@ Public Class ProfileTests
         bCommands.ReleaseHandle()
     End Sub
 
+    ''' <summary>
+    ''' The windows' ids from the top of the stacking order down, as the X server lists them.
+    ''' </summary>
+    Private Shared Function StackingIndex(ByVal form As Form) As Integer
+        Dim xwininfo As Process = Process.Start(New ProcessStartInfo("xwininfo", "-root -tree") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim tree As String = xwininfo.StandardOutput.ReadToEnd()
+        xwininfo.WaitForExit()
+        Return tree.IndexOf("0x" & form.Handle.ToInt32().ToString("x") & " ")
+    End Function
+
+    <Fact>
+    Public Sub ActivatingHookedFormRaisesItsGroup()
+        Dim a As DmoMainForm = Open(Of DmoMainForm)(New Rectangle(100, 100, 300, 360))
+        Dim b As DmoMainForm = Open(Of DmoMainForm)(New Rectangle(405, 100, 300, 360))
+        Dim c As DmoMainForm = Open(Of DmoMainForm)(New Rectangle(700, 500, 300, 360))
+        Drag(b, b.Bounds)
+        Assert.True(StackingIndex(c) < StackingIndex(a))
+
+        ' WM_ACTIVATE with WA_ACTIVE.
+        SendMessage(b.Handle.ToInt32(), 6, 1, 0)
+        Application.DoEvents()
+
+        Assert.True(StackingIndex(b) < StackingIndex(a))
+        Assert.True(StackingIndex(a) < StackingIndex(c))
+    End Sub
+
+    ''' <summary>
+    ''' Runs action while a timer answers the modal windows it opens: a file dialog is confirmed,
+    ''' a message box is closed and its title kept.
+    ''' </summary>
+    Private Shared Function AnswerDialogs(ByVal action As Action) As List(Of String)
+        Dim titles As New List(Of String)
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   For Each dialog As Form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList()
+                                       Dim confirm As Button = dialog.Controls.OfType(Of Button)().FirstOrDefault(Function(button) button.Text = "Open" OrElse button.Text = "Save")
+                                       If confirm IsNot Nothing Then
+                                           confirm.PerformClick()
+                                       Else
+                                           titles.Add(dialog.Text)
+                                           dialog.Close()
+                                       End If
+                                   Next
+                               End Sub
+        timer.Start()
+        action()
+        timer.Dispose()
+        Return titles
+    End Function
+
+    <Fact>
+    Public Sub DemoProfileButtonsGoThroughTheirDialogsAndShowWhyALoadFailed()
+        OpenLayout()
+        m_a.ofdProfileSaver.FileName = m_file
+        Assert.Empty(AnswerDialogs(Sub() Raise(m_a.btnSaveProfile)))
+        Assert.True(File.Exists(m_file))
+
+        m_c.Close()
+        m_a.ofdProfileLoader.FileName = m_file
+        Assert.Equal(New String() {"Unable to Load Profile"}, AnswerDialogs(Sub() Raise(m_a.btnLoadProfile)))
+    End Sub
+
     <Fact>
     Public Sub UserKeyBoxSetsKeyWhenFocusLeavesAndEmptyBoxKeepsIt()
         Dim form As DmoMainForm = Open(Of DmoMainForm)(New Rectangle(100, 100, 300, 360))

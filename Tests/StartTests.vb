@@ -33,4 +33,21 @@ Public Class StartTests
         Assert.True(Surfaces(3).AppBar.Enabled)
         Assert.True(Surfaces(3).Rollup.CustomButton)
     End Sub
+
+    <Fact>
+    Public Sub ClosingMainFormEndsProgramAfterDisposingCollection()
+        Dim running As StickySurfaceCollection = Nothing
+        Dim timer As New Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   timer.Stop()
+                                   running = DmoMainModule.surfacesCollection
+                                   Application.OpenForms.OfType(Of DmoMainForm)().First().Close()
+                               End Sub
+        timer.Start()
+
+        DmoMainModule.Main()
+
+        Assert.Equal(0, running.Count)
+        Assert.Null(DmoMainModule.surfacesCollection)
+    End Sub
 End Class
