@@ -267,11 +267,10 @@ Namespace MagForms
         ''' ABM_NEW or ABM_REMOVE.
         ''' </summary>
         Private Sub Register(ByVal register As Boolean)
-            Dim data As NativeMethods.AppBarData = NewAppBarData()
             If register Then
-                m_registered = NativeMethods.SHAppBarMessage(NativeMethods.ModeNone, data) <> 0
+                m_registered = NativeMethods.SHAppBarMessage(NativeMethods.ModeNone, NewAppBarData()) <> 0
             ElseIf m_registered Then
-                NativeMethods.SHAppBarMessage(NativeMethods.ModeOne, data)
+                NativeMethods.SHAppBarMessage(NativeMethods.ModeOne, NewAppBarData())
                 m_registered = False
                 m_autoHideActive = False
             End If
