@@ -105,5 +105,9 @@ Public Class AppBarTests
         Drag(form, New Rectangle(docked.X, docked.Y, docked.Width + 30, docked.Height), 2)
         Assert.Equal(docked.Width + 30, appBar.DockedSize.Width)
         Assert.Equal(docked.Width + 30, form.Width)
+
+        appBar.AutoResetAutoHide = True
+        form.cboDockEdge.SelectedIndex = 0
+        Assert.False(appBar.AutoHide)
     End Sub
 End Class
