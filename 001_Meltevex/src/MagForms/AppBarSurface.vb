@@ -371,8 +371,9 @@ Namespace MagForms
 
                     If m.Msg = NativeMethods.MessageMoving Then
                         If m_dock = DockEdges.Float Then
-                            If EdgeCrossed(bounds) = DockEdges.Float Then Return False
-                            Dock = EdgeCrossed(bounds)
+                            Dim edge As DockEdges = EdgeCrossed(bounds)
+                            If edge = DockEdges.Float Then Return False
+                            Dock = edge
                         ElseIf DistanceFromEdge(bounds) > m_dragPixels Then
                             m_floatBounds.Location = bounds.Location
                             Dock = DockEdges.Float
