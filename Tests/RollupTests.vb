@@ -44,26 +44,21 @@ Public Class RollupTests
         Dim rollup As RollupSupport = Surface(form).Rollup
         Dim clicks As Integer = 0
         AddHandler rollup.CaptionButtonClick, Sub(sender, e) clicks += 1
-        Dim x As Integer = form.Right - SystemInformation.FrameBorderSize.Width - 3 * SystemInformation.CaptionButtonSize.Width - 11
-        Dim y As Integer = form.Top + SystemInformation.FrameBorderSize.Height + SystemInformation.CaptionHeight \ 2
-        Dim point As Integer = (y << 16) Or x
 
         Raise(form.chkDisplayRollupButton)
         Assert.False(rollup.CustomButton)
-        SendMessage(form.Handle.ToInt32(), WM_NCLBUTTONDOWN, 0, point)
-        SendMessage(form.Handle.ToInt32(), WM_NCLBUTTONUP, 0, point)
+        ClickCaptionButton(form)
         Assert.Equal(0, clicks)
         Assert.Equal(RollupSupport.RollupStates.RollDown, rollup.State)
 
         Raise(form.chkDisplayRollupButton)
-        SendMessage(form.Handle.ToInt32(), WM_NCLBUTTONDOWN, 0, point)
-        SendMessage(form.Handle.ToInt32(), WM_NCLBUTTONUP, 0, point)
+        ClickCaptionButton(form)
         Assert.Equal(1, clicks)
         Assert.Equal(RollupSupport.RollupStates.RollUp, rollup.State)
     End Sub
 
     <Fact>
-    Public Sub AnotherFormCutsItsButtonBitmapsFromTheStrip()
+    Public Sub AnotherFormCutsItsButtonBitmapsFromTheStripAndRollsUpToItsCaption()
         Dim form As AnotherForm = Open(Of AnotherForm)(New Rectangle(100, 100, 300, 300))
         Dim strip As Bitmap = DirectCast(New Resources.ResourceManager("DemoApplication.CustomButtons", GetType(AnotherForm).Assembly).GetObject("CustomButtons"), Bitmap)
 
@@ -74,5 +69,21 @@ Public Class RollupTests
                 Assert.Equal(strip.GetPixel(17 * state + pixel.X, pixel.Y).ToArgb(), tile.GetPixel(pixel.X, pixel.Y).ToArgb())
             Next
         Next
+
+        ' AnotherForm sets no Rollup.Size: only its caption and frame stay.
+        ClickCaptionButton(form)
+        Assert.Equal(New Rectangle(100, 100, 300, SystemInformation.CaptionHeight + 2 * SystemInformation.FrameBorderSize.Height), form.Bounds)
+        ClickCaptionButton(form)
+        Assert.Equal(New Rectangle(100, 100, 300, 300), form.Bounds)
+    End Sub
+
+    ''' <summary>
+    ''' A click on the custom caption button as Windows reports it: button down and up at its point.
+    ''' </summary>
+    Private Shared Sub ClickCaptionButton(ByVal form As Form)
+        Dim x As Integer = form.Right - SystemInformation.FrameBorderSize.Width - 3 * SystemInformation.CaptionButtonSize.Width - 11
+        Dim y As Integer = form.Top + SystemInformation.FrameBorderSize.Height + SystemInformation.CaptionHeight \ 2
+        SendMessage(form.Handle.ToInt32(), WM_NCLBUTTONDOWN, 0, (y << 16) Or x)
+        SendMessage(form.Handle.ToInt32(), WM_NCLBUTTONUP, 0, (y << 16) Or x)
     End Sub
 End Class

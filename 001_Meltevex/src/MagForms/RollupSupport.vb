@@ -66,7 +66,6 @@ Namespace MagForms
         Friend Sub New(ByVal formToRoll As Form)
             m_form = formToRoll
             m_restoredBounds = formToRoll.Bounds
-            m_size = formToRoll.Size
         End Sub
 
 #Region " Properties "
@@ -81,7 +80,7 @@ Namespace MagForms
                 ' up is restored where it now is.
                 If Value = RollupStates.RolledUpState Then
                     m_restoredBounds = m_form.Bounds
-                    m_rolledUpBounds = New Rectangle(m_form.Location, m_size)
+                    m_rolledUpBounds = New Rectangle(m_form.Location, If(m_size.Width = 0, New Size(m_form.Width, SystemInformation.CaptionHeight + 2 * SystemInformation.FrameBorderSize.Height), m_size))
                 Else
                     m_rolledUpBounds = m_form.Bounds
                     m_restoredBounds = New Rectangle(m_form.Location, m_restoredBounds.Size)
@@ -97,7 +96,8 @@ Namespace MagForms
         End Property
 
         ''' <summary>
-        ''' The size the form takes rolled up.
+        ''' The size the form takes rolled up. Until it is set (Width 0), the form keeps its width
+        ''' and only its caption and frame stay.
         ''' </summary>
         Public Property Size() As Size
             Get
