@@ -3,9 +3,6 @@ Imports DemoApplication
 Public Class AppBarTests
     Inherits FormTest
 
-    Private Const WM_MOUSEMOVE As Integer = 512
-    Private Const WM_MOUSELEAVE As Integer = 675
-
     Private Function Docked(ByVal edge As AppBarSurface.DockEdges, ByVal size As Size) As Rectangle
         Select Case edge
             Case AppBarSurface.DockEdges.Left
@@ -86,19 +83,26 @@ Public Class AppBarTests
         Raise(form.chkEnableAppBar)
         form.cboDockEdge.SelectedIndex = 1
         Dim docked As Rectangle = form.Bounds
-        Cursor.Position = New Point(WorkingArea.Right - 5, WorkingArea.Bottom - 5)
+        Dim outside As New Point(WorkingArea.Right - 5, WorkingArea.Bottom - 5)
 
+        ' Only the real pointer moves; the program's own message loop hides and shows the bar.
         Assert.True(form.chkAutoHide.Checked)
-        SendMessage(form.Handle.ToInt32(), WM_MOUSELEAVE, 0, 0)
+        Cursor.Position = outside
+        RunMessageLoop()
         Assert.Equal(4, Rectangle.Intersect(form.Bounds, WorkingArea).Width)
-        SendMessage(form.Handle.ToInt32(), WM_MOUSEMOVE, 0, 0)
+        Cursor.Position = New Point(WorkingArea.Left, WorkingArea.Top + 100)
+        RunMessageLoop()
+        Assert.Equal(docked, form.Bounds)
+        Raise(form.chkAutoHide)
+        Cursor.Position = outside
+        RunMessageLoop()
         Assert.Equal(docked, form.Bounds)
 
         Raise(form.chkAppBarOnTop)
         Assert.True(form.TopMost)
 
         Raise(form.chkAppBarTaskbar)
-        Assert.False(form.ShowInTaskbar)
+        Assert.False(appBar.ShowInTaskBar)
 
         ' A docked, sizable bar is sized on its inner edge (WMSZ_RIGHT at the left edge).
         Raise(form.chkAppBarSizable)
@@ -106,8 +110,19 @@ Public Class AppBarTests
         Assert.Equal(docked.Width + 30, appBar.DockedSize.Width)
         Assert.Equal(docked.Width + 30, form.Width)
 
+        Raise(form.chkAutoHide)
         appBar.AutoResetAutoHide = True
         form.cboDockEdge.SelectedIndex = 0
         Assert.False(appBar.AutoHide)
+    End Sub
+
+    ''' <summary>
+    ''' Lets the message loop run for half a second, as the program's would while the user waits.
+    ''' </summary>
+    Private Shared Sub RunMessageLoop()
+        Dim until As Date = Date.Now.AddMilliseconds(500)
+        Do While Date.Now < until
+            Application.DoEvents()
+        Loop
     End Sub
 End Class

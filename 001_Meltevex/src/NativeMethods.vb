@@ -23,7 +23,6 @@ Friend Module NativeMethods
     Friend Const MessageMouseMove As Integer = 512
     Friend Const MessageLeftButtonDown As Integer = 513
     Friend Const MessageLeftButtonUp As Integer = 514
-    Friend Const MessageMouseLeave As Integer = 675
     Friend Const SysCommandMoveCaption As Integer = 61458
     Friend Const MessageSysCommand As Integer = 274
     Friend Const MessageClose As Integer = 16

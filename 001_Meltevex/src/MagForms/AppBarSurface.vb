@@ -73,6 +73,10 @@ Namespace MagForms
         ''' </summary>
         Private m_floatBounds As Rectangle
         Private m_dockedBounds As Rectangle
+        ''' <summary>
+        ''' Checks the pointer while the bar auto-hides: a hidden bar gets no mouse messages.
+        ''' </summary>
+        Private WithEvents m_autoHideTimer As New Timer With {.Interval = 200}
         Private m_disposed As Boolean
 #End Region
 
@@ -201,7 +205,7 @@ Namespace MagForms
         ''' </summary>
         Public Property ShowInTaskBar() As Boolean
             Get
-                Return m_form.ShowInTaskbar
+                Return (NativeMethods.GetWindowLong(m_form.Handle.ToInt32(), NativeMethods.OffsetNegative20) And NativeMethods.ExStyleAppWindow) <> 0
             End Get
             Set(ByVal Value As Boolean)
                 Dim style As Integer = NativeMethods.GetWindowLong(m_form.Handle.ToInt32(), NativeMethods.OffsetNegative20) 'GWL_EXSTYLE
@@ -273,6 +277,7 @@ Namespace MagForms
                 NativeMethods.SHAppBarMessage(NativeMethods.ModeOne, NewAppBarData())
                 m_registered = False
                 m_autoHideActive = False
+                m_autoHideTimer.Enabled = False
             End If
         End Sub
 
@@ -281,6 +286,7 @@ Namespace MagForms
             data.LParam = If(m_autoHide, 1, 0)
             ' ABM_SETAUTOHIDEBAR answers 0 when another bar already hides at this edge.
             m_autoHideActive = NativeMethods.SHAppBarMessage(NativeMethods.ModeEight, data) <> 0 AndAlso m_autoHide
+            m_autoHideTimer.Enabled = m_autoHideActive
             If Not m_autoHideActive AndAlso m_hidden Then ShowBar()
         End Sub
 
@@ -307,6 +313,14 @@ Namespace MagForms
         Private Sub ShowBar()
             m_hidden = False
             m_form.Bounds = m_dockedBounds
+        End Sub
+
+        ''' <summary>
+        ''' The pointer reaching the strip of a hidden bar shows it; leaving a shown bar hides it.
+        ''' </summary>
+        Private Sub OnAutoHideTimerTick(ByVal sender As Object, ByVal e As EventArgs) Handles m_autoHideTimer.Tick
+            If m_form.Bounds.Contains(Control.MousePosition) <> m_hidden Then Exit Sub
+            If m_hidden Then ShowBar() Else HideBar()
         End Sub
 
         ''' <summary>
@@ -358,7 +372,7 @@ Namespace MagForms
         ''' <summary>
         ''' Sees each message of the form before snapping does, and returns True for those it
         ''' handled: the roll-up button's, a drag that docks or floats the bar, and the sizing of a
-        ''' docked bar. The mouse leaving or coming back hides or shows an auto-hide bar.
+        ''' docked bar.
         ''' </summary>
         Friend Function ProcessMessage(ByRef m As Message) As Boolean
             If m_rollup.ProcessMessage(m) Then Return True
@@ -395,10 +409,6 @@ Namespace MagForms
                     nativeBounds.Bottom = m_form.Bottom
                     Marshal.StructureToPtr(nativeBounds, m.LParam, True)
                     Return True
-                Case NativeMethods.MessageMouseMove
-                    If m_hidden Then ShowBar()
-                Case NativeMethods.MessageMouseLeave
-                    If m_autoHideActive AndAlso Not m_hidden AndAlso m_dock <> DockEdges.Float AndAlso Not m_form.Bounds.Contains(Control.MousePosition) Then HideBar()
             End Select
             Return False
         End Function
@@ -407,6 +417,7 @@ Namespace MagForms
             If Not m_disposed Then
                 m_disposed = True
                 Register(False)
+                m_autoHideTimer.Dispose()
             End If
         End Sub
 
