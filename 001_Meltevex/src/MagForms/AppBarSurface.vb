@@ -66,7 +66,6 @@ Namespace MagForms
         Private m_autoResetAutoHide As Boolean
         Private m_stayOnTop As Boolean
         Private m_registered As Boolean
-        Private m_autoHideActive As Boolean
         Private m_hidden As Boolean
         ''' <summary>
         ''' The bounds the form had before it docked, and those it has docked while it is hidden.
@@ -74,7 +73,8 @@ Namespace MagForms
         Private m_floatBounds As Rectangle
         Private m_dockedBounds As Rectangle
         ''' <summary>
-        ''' Checks the pointer while the bar auto-hides: a hidden bar gets no mouse messages.
+        ''' Runs while the shell lets the bar auto-hide, and checks the pointer: a hidden bar gets no
+        ''' mouse messages.
         ''' </summary>
         Private WithEvents m_autoHideTimer As New Timer With {.Interval = 200}
         Private m_disposed As Boolean
@@ -276,7 +276,6 @@ Namespace MagForms
             ElseIf m_registered Then
                 NativeMethods.SHAppBarMessage(NativeMethods.ModeOne, NewAppBarData())
                 m_registered = False
-                m_autoHideActive = False
                 m_autoHideTimer.Enabled = False
             End If
         End Sub
@@ -285,9 +284,8 @@ Namespace MagForms
             Dim data As NativeMethods.AppBarData = NewAppBarData()
             data.LParam = If(m_autoHide, 1, 0)
             ' ABM_SETAUTOHIDEBAR answers 0 when another bar already hides at this edge.
-            m_autoHideActive = NativeMethods.SHAppBarMessage(NativeMethods.ModeEight, data) <> 0 AndAlso m_autoHide
-            m_autoHideTimer.Enabled = m_autoHideActive
-            If Not m_autoHideActive AndAlso m_hidden Then ShowBar()
+            m_autoHideTimer.Enabled = NativeMethods.SHAppBarMessage(NativeMethods.ModeEight, data) <> 0 AndAlso m_autoHide
+            If Not m_autoHideTimer.Enabled AndAlso m_hidden Then ShowBar()
         End Sub
 
         ''' <summary>
