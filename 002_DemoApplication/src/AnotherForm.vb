@@ -39,6 +39,7 @@ Public Class AnotherForm
          gr.DrawImage(btnBmp, 0, 0, New Rectangle(17 * range, 0, 17, 17), GraphicsUnit.Pixel)
          gr.Dispose()
       Next
+      btnBmp.Dispose()
 
    End Sub
 

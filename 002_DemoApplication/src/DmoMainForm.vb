@@ -88,6 +88,7 @@ Public Class DmoMainForm
             ' has been drawn.
             g.Dispose()
         Next intCounter
+        img.Dispose()
     End Sub
 
     ''' <summary>

@@ -1368,7 +1368,7 @@ Partial Public NotInheritable Class StickySurface
 
     ''' <summary>
     ''' Docking turns stickiness off and releases all hooks. Floating again restores the value saved
-    ''' before docking.
+    ''' before docking, and clears it for the next time the form docks.
     ''' </summary>
     Private Sub OnAppBarDockChanged(ByVal sender As Object, ByVal e As AppBarSurface.DockChangedEventArgs)
         If e.DockEdge <> AppBarSurface.DockEdges.Float Then
@@ -1379,6 +1379,7 @@ Partial Public NotInheritable Class StickySurface
             End If
         Else
             m_isSticky = m_stickyBeforeDock
+            m_stickyBeforeDock = False
         End If
     End Sub
 

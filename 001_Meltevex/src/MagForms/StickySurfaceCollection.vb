@@ -202,8 +202,8 @@ Namespace MagForms
             Try
                 ' Raised before Dispose so handlers still see a live surface. List.Remove then
                 ' runs OnRemove, which raises the event and calls Dispose again, so both must
-                ' tolerate a second call. Any exception is swallowed, and the surface can then
-                ' stay in the list.
+                ' tolerate a second call. Any exception goes on to the caller, and the surface
+                ' then stays in the list.
                 RaiseEvent SurfaceCollectionChanged(stickySurf, True)
 
                 'iCS dispose the surface
@@ -213,7 +213,7 @@ Namespace MagForms
                 List.Remove(stickySurf)
 
             Catch ex As Exception
-
+                Throw
             End Try
         End Sub
 
@@ -349,10 +349,11 @@ Namespace MagForms
                             subProfile = CType(savedEnum.Current, StickyProfile.ProfileHook)
 
                             ' A hook A to B of type T is the same link as B to A of FlipHook(T).
-                            ' If B's side is already saved, with remote key B and the flipped
-                            ' type, this one is skipped. The match checks only the remote key and
-                            ' type. createNewHook True means skip.
+                            ' If B's side is already saved, with local key B, remote key A and
+                            ' the flipped type, this one is skipped. The match checks both keys
+                            ' and the type. createNewHook True means skip.
                             If sf.UserKey = subProfile.RemoteSurfaceKey AndAlso _
+                               h.TargetSurface.UserKey = subProfile.LocalSurfaceKey AndAlso _
                                StickyHook.FlipHook(h.Type) = subProfile.HookType Then
 
                                 'iCS going to duplicate -- cancel out this entry
@@ -402,6 +403,7 @@ Namespace MagForms
                             subProfile = CType(savedEnum.Current, StickyProfile.ProfileHook)
 
                             If sf.UserKey = subProfile.RemoteSurfaceKey AndAlso _
+                               h.TargetSurface.UserKey = subProfile.LocalSurfaceKey AndAlso _
                                StickyHook.FlipHook(h.Type) = subProfile.HookType Then
 
                                 'iCS going to duplicate -- cancel out this entry
@@ -432,13 +434,14 @@ Namespace MagForms
                 End If
             End While
 
-            ' FileMode.Create overwrites an existing file.
-            Dim file As New FileStream(filename, FileMode.Create)
+            ' FileMode.Create overwrites an existing file. The file is closed even when Serialize
+            ' throws.
+            Using file As New FileStream(filename, FileMode.Create)
 
-            'iCS save the data
-            _serializer = New XmlSerializer(GetType(StickyProfile))
-            _serializer.Serialize(file, profile)
-            file.Close()
+                'iCS save the data
+                _serializer = New XmlSerializer(GetType(StickyProfile))
+                _serializer.Serialize(file, profile)
+            End Using
         End Sub
 
         '//////////////////////////////////////////////////////////////
@@ -459,15 +462,15 @@ Namespace MagForms
             '\\\\\\\\\\\\\\\\\\\\\\\\\\\\\
             If filename = "" Then Throw New ArgumentNullException
 
-            ' FileMode.Open throws if the file does not exist.
-            Dim file As New FileStream(filename, FileMode.Open)
+            ' FileMode.Open throws if the file does not exist. The file is closed even when
+            ' Deserialize throws.
+            Using file As New FileStream(filename, FileMode.Open)
 
-            ' Assigning to the function name sets the return value. The layout is not applied
-            ' here.
-            LoadProfile = CType( _
-               _serializer.Deserialize(file), StickyProfile)
-
-            file.Close()
+                ' Assigning to the function name sets the return value. The layout is not applied
+                ' here.
+                LoadProfile = CType( _
+                   _serializer.Deserialize(file), StickyProfile)
+            End Using
         End Function
 
         '//////////////////////////////////////////////////////////////
@@ -781,7 +784,7 @@ Namespace MagForms
                 CType(value, IDisposable).Dispose()
 
             Catch ex As Exception
-
+                Throw
             End Try
         End Sub
 
