@@ -34,17 +34,17 @@ Friend Module NativeMethods
     Friend Const MessageNcLeftButtonUp As Integer = 162
     Friend Const HitTestFrameFlag As Integer = 262144
     Friend Const HitTestCaption As Integer = 2
-    Friend Const HitTestBorderFlag As Integer = 18
+    Friend Const HitTestBorder As Integer = 18
     Friend Const ExStyleFlagMask As Integer = 32768
     Friend Const ExStyleCombinedMask As Integer = 33024
     Friend Const ExStyleAppWindow As Integer = 262144
-    Friend Const ModeNone As Integer = 0
-    Friend Const ModeOne As Integer = 1
-    Friend Const ModeTwo As Integer = 2
-    Friend Const ModeThree As Integer = 3
+    Friend Const AppBarMessageNew As Integer = 0
+    Friend Const AppBarMessageRemove As Integer = 1
+    Friend Const AppBarMessageQueryPos As Integer = 2
+    Friend Const AppBarMessageSetPos As Integer = 3
     Friend Const ModeSix As Integer = 6
     Friend Const ModeNine As Integer = 9
-    Friend Const ModeEight As Integer = 8
+    Friend Const AppBarMessageSetAutoHideBar As Integer = 8
     Friend Const ModeOneAlt As Integer = 1
     Friend Const ModeThreeAlt As Integer = 3
     Friend Const ModeZeroAlt As Integer = 0
@@ -83,7 +83,7 @@ Friend Module NativeMethods
     Friend Const ModeTwoTer As Integer = 2
     Friend Const ModeSixteenBis As Integer = 16
     Friend Const FlagValue268435456 As Integer = 268435456
-    Friend Const OffsetNegative20 As Integer = -20
+    Friend Const WindowLongExStyle As Integer = -20
     Friend Const ModeFourBis As Integer = 4
     Friend Const Mode256 As Integer = 256
     Friend Const ModeSixteenTer As Integer = 16
@@ -95,7 +95,7 @@ Friend Module NativeMethods
     Friend Const ModeFourTer As Integer = 4
     Friend Const ModeSixteenQuad As Integer = 16
     Friend Const ModeTwoQuad As Integer = 2
-    Friend Const Mode533 As Integer = 533
+    Friend Const WindowPosMoveOnly As Integer = 533
     Friend Const ModeOneQuad As Integer = 1
     Friend Const ModeTwoQuint As Integer = 2
     Friend Const ModeThreeQuint As Integer = 3
@@ -111,10 +111,10 @@ Friend Module NativeMethods
     Friend Const ModeThreeSext As Integer = 3
     Friend Const ModeOneSept As Integer = 1
     Friend Const ModeSixSept As Integer = 6
-    Friend Const SysCommandMask61488 As Integer = 61488
-    Friend Const SysCommandMask61472 As Integer = 61472
-    Friend Const SysCommandMask61728 As Integer = 61728
-    Friend Const Mode163 As Integer = 163
+    Friend Const SysCommandMaximize As Integer = 61488
+    Friend Const SysCommandMinimize As Integer = 61472
+    Friend Const SysCommandRestore As Integer = 61728
+    Friend Const MessageNcLeftButtonDoubleClick As Integer = 163
 
 #End Region
 
@@ -148,7 +148,7 @@ Friend Module NativeMethods
             ByVal hWnd As Integer, _
             ByVal Msg As Integer, _
             ByVal wParam As Integer, _
-            ByVal lParam1 As Integer) As Integer
+            ByVal lParam As Integer) As Integer
 
 
     ''' <summary>

@@ -9,18 +9,6 @@ Imports DemoApplication
 Public MustInherit Class FormTest
     Implements IDisposable
 
-    Friend Const WM_ENTERSIZEMOVE As Integer = 561
-    Friend Const WM_EXITSIZEMOVE As Integer = 562
-    Friend Const WM_MOVING As Integer = 534
-    Friend Const WM_SIZING As Integer = 532
-
-    Friend Structure NativeRect
-        Friend Left, Top, Right, Bottom As Integer
-    End Structure
-
-    Friend Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hWnd As Integer, ByVal Msg As Integer, ByVal wParam As Integer, ByRef lParam As NativeRect) As Integer
-    Friend Declare Function SendMessage Lib "user32.dll" Alias "SendMessageA" (ByVal hWnd As Integer, ByVal Msg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
-
     Protected ReadOnly Surfaces As StickySurfaceCollection
 
     Protected Sub New()
@@ -58,11 +46,11 @@ Public MustInherit Class FormTest
     Protected Function Drag(ByVal form As Form, ByVal proposed As Rectangle, Optional ByVal sizingEdge As Integer = 0, Optional ByVal mouseMove As Integer = 0) As Rectangle
         Dim handle As Integer = form.Handle.ToInt32()
         Dim rect As New NativeRect With {.Left = proposed.Left, .Top = proposed.Top, .Right = proposed.Right, .Bottom = proposed.Bottom}
-        SendMessage(handle, WM_ENTERSIZEMOVE, 0, 0)
+        SendMessage(handle, MessageEnterSizeMove, 0, 0)
         Cursor.Position = New Point(Cursor.Position.X + mouseMove, Cursor.Position.Y)
-        SendMessage(handle, If(sizingEdge = 0, WM_MOVING, WM_SIZING), sizingEdge, rect)
+        SendMessage(handle, If(sizingEdge = 0, MessageMoving, MessageSizing), sizingEdge, rect)
         form.Bounds = Rectangle.FromLTRB(rect.Left, rect.Top, rect.Right, rect.Bottom)
-        SendMessage(handle, WM_EXITSIZEMOVE, 0, 0)
+        SendMessage(handle, MessageExitSizeMove, 0, 0)
         Application.DoEvents()
         Return form.Bounds
     End Function

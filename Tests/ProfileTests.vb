@@ -87,25 +87,24 @@ Public Class ProfileTests
             AssignHandle(form.Handle)
         End Sub
         Protected Overrides Sub WndProc(ByRef m As Message)
-            If m.Msg = 274 Then Commands.Add(m.WParam.ToInt32())
+            If m.Msg = MessageSysCommand Then Commands.Add(m.WParam.ToInt32())
         End Sub
     End Class
 
     <Fact>
     Public Sub WindowCommandsArePassedOnceToHookedForms()
-        Const SC_MINIMIZE As Integer = 61472, SC_MAXIMIZE As Integer = 61488, SC_RESTORE As Integer = 61728
         OpenLayout()
         Surface(m_b).Rollup.State = RollupSupport.RollupStates.RollDown
         Dim aCommands As New CommandRecorder(m_a)
         Dim bCommands As New CommandRecorder(m_b)
 
-        SendMessage(m_a.Handle.ToInt32(), 274, SC_MINIMIZE, 0)
-        SendMessage(m_a.Handle.ToInt32(), 274, SC_RESTORE, 0)
-        ' WM_NCLBUTTONDBLCLK on the caption of a normal form maximizes the group.
-        SendMessage(m_a.Handle.ToInt32(), 163, 2, 0)
+        SendMessage(m_a.Handle.ToInt32(), MessageSysCommand, SysCommandMinimize, 0)
+        SendMessage(m_a.Handle.ToInt32(), MessageSysCommand, SysCommandRestore, 0)
+        ' A double click on the caption of a normal form maximizes the group.
+        SendMessage(m_a.Handle.ToInt32(), MessageNcLeftButtonDoubleClick, HitTestCaption, 0)
 
-        Assert.Equal(New Integer() {SC_MINIMIZE, SC_RESTORE}, aCommands.Commands)
-        Assert.Equal(New Integer() {SC_MINIMIZE, SC_RESTORE, SC_MAXIMIZE}, bCommands.Commands)
+        Assert.Equal(New Integer() {SysCommandMinimize, SysCommandRestore}, aCommands.Commands)
+        Assert.Equal(New Integer() {SysCommandMinimize, SysCommandRestore, SysCommandMaximize}, bCommands.Commands)
         Assert.Empty(New CommandRecorder(m_c).Commands)
         aCommands.ReleaseHandle()
         bCommands.ReleaseHandle()

@@ -3,9 +3,6 @@ Imports DemoApplication
 Public Class RollupTests
     Inherits FormTest
 
-    Private Const WM_NCLBUTTONDOWN As Integer = 161
-    Private Const WM_NCLBUTTONUP As Integer = 162
-
     <Fact>
     Public Sub DoubleClickRollsUpAndBackWithTheDemoLayouts()
         Dim form As DmoMainForm = Open(Of DmoMainForm)(New Rectangle(100, 100, 300, 360))
@@ -83,7 +80,7 @@ Public Class RollupTests
     Private Shared Sub ClickCaptionButton(ByVal form As Form)
         Dim x As Integer = form.Right - SystemInformation.FrameBorderSize.Width - 3 * SystemInformation.CaptionButtonSize.Width - 11
         Dim y As Integer = form.Top + SystemInformation.FrameBorderSize.Height + SystemInformation.CaptionHeight \ 2
-        SendMessage(form.Handle.ToInt32(), WM_NCLBUTTONDOWN, 0, (y << 16) Or x)
-        SendMessage(form.Handle.ToInt32(), WM_NCLBUTTONUP, 0, (y << 16) Or x)
+        SendMessage(form.Handle.ToInt32(), MessageNcLeftButtonDown, 0, (y << 16) Or x)
+        SendMessage(form.Handle.ToInt32(), MessageNcLeftButtonUp, 0, (y << 16) Or x)
     End Sub
 End Class

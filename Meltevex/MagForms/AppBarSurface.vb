@@ -205,16 +205,16 @@ Namespace MagForms
         ''' </summary>
         Public Property ShowInTaskBar() As Boolean
             Get
-                Return (NativeMethods.GetWindowLong(m_form.Handle.ToInt32(), NativeMethods.OffsetNegative20) And NativeMethods.ExStyleAppWindow) <> 0
+                Return (NativeMethods.GetWindowLong(m_form.Handle.ToInt32(), NativeMethods.WindowLongExStyle) And NativeMethods.ExStyleAppWindow) <> 0
             End Get
             Set(ByVal Value As Boolean)
-                Dim style As Integer = NativeMethods.GetWindowLong(m_form.Handle.ToInt32(), NativeMethods.OffsetNegative20) 'GWL_EXSTYLE
+                Dim style As Integer = NativeMethods.GetWindowLong(m_form.Handle.ToInt32(), NativeMethods.WindowLongExStyle)
                 If Value Then
                     style = style Or NativeMethods.ExStyleAppWindow
                 Else
                     style = style And Not NativeMethods.ExStyleAppWindow
                 End If
-                NativeMethods.SetWindowLong(m_form.Handle.ToInt32(), NativeMethods.OffsetNegative20, style)
+                NativeMethods.SetWindowLong(m_form.Handle.ToInt32(), NativeMethods.WindowLongExStyle, style)
             End Set
         End Property
 #End Region
@@ -248,8 +248,8 @@ Namespace MagForms
             data.Bounds.Bottom = docked.Bottom
 
             If Not m_registered Then Register(True)
-            NativeMethods.SHAppBarMessage(NativeMethods.ModeTwo, data) 'ABM_QUERYPOS
-            NativeMethods.SHAppBarMessage(NativeMethods.ModeThree, data) 'ABM_SETPOS
+            NativeMethods.SHAppBarMessage(NativeMethods.AppBarMessageQueryPos, data)
+            NativeMethods.SHAppBarMessage(NativeMethods.AppBarMessageSetPos, data)
             docked = Rectangle.FromLTRB(data.Bounds.Left, data.Bounds.Top, data.Bounds.Right, data.Bounds.Bottom)
             SetAutoHideBar()
 
@@ -272,9 +272,9 @@ Namespace MagForms
         ''' </summary>
         Private Sub Register(ByVal register As Boolean)
             If register Then
-                m_registered = NativeMethods.SHAppBarMessage(NativeMethods.ModeNone, NewAppBarData()) <> 0
+                m_registered = NativeMethods.SHAppBarMessage(NativeMethods.AppBarMessageNew, NewAppBarData()) <> 0
             ElseIf m_registered Then
-                NativeMethods.SHAppBarMessage(NativeMethods.ModeOne, NewAppBarData())
+                NativeMethods.SHAppBarMessage(NativeMethods.AppBarMessageRemove, NewAppBarData())
                 m_registered = False
                 m_autoHideTimer.Enabled = False
             End If
@@ -284,7 +284,7 @@ Namespace MagForms
             Dim data As NativeMethods.AppBarData = NewAppBarData()
             data.LParam = If(m_autoHide, 1, 0)
             ' ABM_SETAUTOHIDEBAR answers 0 when another bar already hides at this edge.
-            m_autoHideTimer.Enabled = NativeMethods.SHAppBarMessage(NativeMethods.ModeEight, data) <> 0 AndAlso m_autoHide
+            m_autoHideTimer.Enabled = NativeMethods.SHAppBarMessage(NativeMethods.AppBarMessageSetAutoHideBar, data) <> 0 AndAlso m_autoHide
             If Not m_autoHideTimer.Enabled AndAlso m_hidden Then ShowBar()
         End Sub
 

@@ -190,7 +190,7 @@ Namespace MagForms
                 Case NativeMethods.MessageNcHitTest
                     If ButtonBounds().Contains(PointFromLParam(m)) Then
                         If m_buttonState = CustomButtonStates.Normal Then SetButtonState(CustomButtonStates.Hot)
-                        m.Result = New IntPtr(NativeMethods.HitTestBorderFlag)
+                        m.Result = New IntPtr(NativeMethods.HitTestBorder)
                         Return True
                     End If
                     If m_buttonState = CustomButtonStates.Hot Then SetButtonState(CustomButtonStates.Normal)

@@ -449,7 +449,7 @@ Partial Public NotInheritable Class StickySurface
                     ' this off. Whatever the appbar handles is not snapped here.
                     handled = True
 
-                    If m.Msg = 534 Then 'WM_MOVING
+                    If m.Msg = NativeMethods.MessageMoving Then
                         Try
                             'a restricted neighbour that lies outside its screen keeps the move away from the appbar
                             For Each hook In XHooks
@@ -499,7 +499,7 @@ Partial Public NotInheritable Class StickySurface
                 If handled Then
                     ' The appbar took over a master's move after it had started. WM_EXITSIZEMOVE
                     ' then releases all hooks.
-                    If m.Msg = 534 AndAlso m_moveState = MoveState.Pending AndAlso m_isMasterSurface = True AndAlso Not m_appBarHandledMove Then
+                    If m.Msg = NativeMethods.MessageMoving AndAlso m_moveState = MoveState.Pending AndAlso m_isMasterSurface = True AndAlso Not m_appBarHandledMove Then
                         m_appBarHandledMove = True
                     End If
                 ElseIf m_isSticky AndAlso m.Msg = 6 Then 'WM_ACTIVATE
@@ -518,7 +518,7 @@ Partial Public NotInheritable Class StickySurface
                         NativeMethods.SetWindowPos(m_wrappedForm.Handle.ToInt32(), 0, 0, 0, 0, 0, 19)
                     End If
                     handled = False
-                ElseIf m_isSticky AndAlso m.Msg = 274 Then 'WM_SYSCOMMAND
+                ElseIf m_isSticky AndAlso m.Msg = NativeMethods.MessageSysCommand Then
                     'pass minimize, maximize and restore on to the hooked neighbours
                     Dim myState As FormWindowState = CType(-1, FormWindowState)
                     Dim posParams As ArrayList
@@ -527,11 +527,11 @@ Partial Public NotInheritable Class StickySurface
                     ' messages stops a neighbour from forwarding a forwarded command again.
                     If m.LParam.ToInt32() <> -1 Then
                         Select Case m.WParam.ToInt32()
-                            Case 61472 'SC_MINIMIZE
+                            Case NativeMethods.SysCommandMinimize
                                 myState = FormWindowState.Minimized
-                            Case 61488 'SC_MAXIMIZE
+                            Case NativeMethods.SysCommandMaximize
                                 myState = FormWindowState.Maximized
-                            Case 61728 'SC_RESTORE
+                            Case NativeMethods.SysCommandRestore
                                 myState = FormWindowState.Normal
                         End Select
 
@@ -541,13 +541,13 @@ Partial Public NotInheritable Class StickySurface
                             posParams = Nothing
                         End If
                     End If
-                ElseIf m_isSticky AndAlso m.Msg = 163 Then 'WM_NCLBUTTONDBLCLK
+                ElseIf m_isSticky AndAlso m.Msg = NativeMethods.MessageNcLeftButtonDoubleClick Then
                     Dim state As FormWindowState = CType(-1, FormWindowState)
                     Dim posParams As ArrayList
 
                     ' Only a double click on the caption (HTCAPTION) toggles the state. A
                     ' minimized form yields no state, and nothing is forwarded.
-                    If m.WParam.ToInt32() = 2 Then 'HTCAPTION
+                    If m.WParam.ToInt32() = NativeMethods.HitTestCaption Then
                         'the caption has been double clicked
                         Select Case m_wrappedForm.WindowState
                             Case FormWindowState.Normal
@@ -562,7 +562,7 @@ Partial Public NotInheritable Class StickySurface
                             posParams = Nothing
                         End If
                     End If
-                ElseIf m_isSticky AndAlso m.Msg = 561 Then 'WM_ENTERSIZEMOVE
+                ElseIf m_isSticky AndAlso m.Msg = NativeMethods.MessageEnterSizeMove Then
                     If m_activeXHook IsNot Nothing Then m_activeXHook.MouseDownPos = currentMousePosition
                     If m_activeYHook IsNot Nothing Then m_activeYHook.MouseDownPos = currentMousePosition
 
@@ -617,16 +617,16 @@ Partial Public NotInheritable Class StickySurface
                     For Each hook In YHooks
                         hook.HookY = hook.GetPos(Me)
                     Next
-                ElseIf m_isSticky AndAlso (m.Msg = 534 OrElse m.Msg = 532) Then 'WM_MOVING, WM_SIZING
+                ElseIf m_isSticky AndAlso (m.Msg = NativeMethods.MessageMoving OrElse m.Msg = NativeMethods.MessageSizing) Then
                     ' Any WM_MOVING or WM_SIZING that reaches snapping clears the flag. Hooks are
                     ' therefore released only if the appbar handled the last move message.
                     If m_appBarHandledMove Then m_appBarHandledMove = False
                     If m_moveState = MoveState.Idle Then
-                        If m.Msg = 534 Then
+                        If m.Msg = NativeMethods.MessageMoving Then
                             ' Idle becomes Pending on the first WM_MOVING and Dragging on the
                             ' first WM_SIZING, so Dragging means the form is being sized.
                             m_moveState = MoveState.Pending
-                        ElseIf m.Msg = 532 Then
+                        ElseIf m.Msg = NativeMethods.MessageSizing Then
                             m_moveState = MoveState.Dragging
                             sizingEdge = m.WParam.ToInt32()
                             ' Sizing starts with no active hook. Only a hook on the dragged edge,
@@ -832,10 +832,10 @@ Partial Public NotInheritable Class StickySurface
                             ' SWP_NOOWNERZORDER, so the windows only move. The count passed to
                             ' BeginDeferWindowPos is one more than the group, to make room for the
                             ' master in the same batch.
-                            deferHandle = NativeMethods.DeferWindowPos(deferHandle, m_wrappedForm.Handle.ToInt32(), 0, bounds.X, bounds.Y, 0, 0, 533)
+                            deferHandle = NativeMethods.DeferWindowPos(deferHandle, m_wrappedForm.Handle.ToInt32(), 0, bounds.X, bounds.Y, 0, 0, NativeMethods.WindowPosMoveOnly)
                             For Each surface In m_xPlottedSurfaces
                                 With surface
-                                    deferHandle = NativeMethods.DeferWindowPos(deferHandle, .m_wrappedForm.Handle.ToInt32(), 0, .m_wrappedForm.Location.X + deltaX, .m_wrappedForm.Location.Y + deltaY, 0, 0, 533)
+                                    deferHandle = NativeMethods.DeferWindowPos(deferHandle, .m_wrappedForm.Handle.ToInt32(), 0, .m_wrappedForm.Location.X + deltaX, .m_wrappedForm.Location.Y + deltaY, 0, 0, NativeMethods.WindowPosMoveOnly)
                                 End With
                             Next
                             NativeMethods.EndDeferWindowPos(deferHandle)
@@ -855,7 +855,7 @@ Partial Public NotInheritable Class StickySurface
                     ' Storing the snapped rectangle makes the next step measure from where the
                     ' form actually went.
                     lastBounds = bounds
-                ElseIf m_isSticky AndAlso m.Msg = 562 Then 'WM_EXITSIZEMOVE
+                ElseIf m_isSticky AndAlso m.Msg = NativeMethods.MessageExitSizeMove Then
                     If m_isMasterSurface = True AndAlso m_moveState <> MoveState.Dragging Then isGroupMove = True Else isGroupMove = False
 
                     If m_appBarHandledMove Then
@@ -1250,8 +1250,6 @@ Partial Public NotInheritable Class StickySurface
     End Sub
 
     Private Sub EnumerateHooks(ByVal surfaces As ArrayList, Optional ByVal state As FormWindowState = CType(-1, FormWindowState), Optional ByVal bringToFront As Boolean = False, Optional ByVal hookType As StickyHook.HookTypes = StickyHook.HookTypes.Float, Optional ByVal updateScreen As Boolean = False)
-        Dim result As Integer
-
         surfaces.Add(Me)
         ' Me is added first, and the root surface itself is skipped. Only neighbours are raised,
         ' resized or re-screened, while the caller acts on its own form. The list is also the
@@ -1268,11 +1266,11 @@ Partial Public NotInheritable Class StickySurface
                     Case FormWindowState.Normal
                         ' lParam -1 marks the command as forwarded, so the receiving surface does
                         ' not pass it on.
-                        result = NativeMethods.SendMessage(m_wrappedForm.Handle.ToInt32(), 274, 61728, -1)
+                        NativeMethods.SendMessage(m_wrappedForm.Handle.ToInt32(), NativeMethods.MessageSysCommand, NativeMethods.SysCommandRestore, -1)
                     Case FormWindowState.Minimized
-                        result = NativeMethods.SendMessage(m_wrappedForm.Handle.ToInt32(), 274, 61472, -1)
+                        NativeMethods.SendMessage(m_wrappedForm.Handle.ToInt32(), NativeMethods.MessageSysCommand, NativeMethods.SysCommandMinimize, -1)
                     Case FormWindowState.Maximized
-                        result = NativeMethods.SendMessage(m_wrappedForm.Handle.ToInt32(), 274, 61488, -1)
+                        NativeMethods.SendMessage(m_wrappedForm.Handle.ToInt32(), NativeMethods.MessageSysCommand, NativeMethods.SysCommandMaximize, -1)
                 End Select
             End If
 
