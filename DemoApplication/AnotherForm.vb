@@ -43,7 +43,7 @@ Public Class AnotherForm
 
    End Sub
 
-   Private Sub Form1_Closed(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Closed
+   Private Sub AnotherForm_Closed(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Closed
       surfacesCollection.Remove(Me)
 
    End Sub

@@ -154,8 +154,7 @@ Public Class DmoMainForm
         ' The surface may refuse the edge, so it is read back. Resetting the combo raises this
         ' handler again with the accepted edge, and that second pass finds the values equal and
         ' stops.
-        If cboDockEdge.SelectedIndex - 1 = stickySurf.AppBar.Dock Then
-        Else
+        If cboDockEdge.SelectedIndex - 1 <> stickySurf.AppBar.Dock Then
             cboDockEdge.SelectedIndex = stickySurf.AppBar.Dock + 1
         End If
     End Sub
@@ -185,8 +184,7 @@ Public Class DmoMainForm
 
     Private Sub tbUserKey_Leave(ByVal sender As Object, ByVal e As System.EventArgs) Handles tbUserKey.Leave
         ' An empty box is ignored, so clearing the text keeps the surface's previous key.
-        If tbUserKey.Text = "" Then
-        Else
+        If tbUserKey.Text <> "" Then
             stickySurf.UserKey = tbUserKey.Text
         End If
     End Sub
@@ -215,8 +213,7 @@ Public Class DmoMainForm
     Private Sub AppBar_DockChanged(ByVal sender As Object, ByVal e As AppBarSurface.DockChangedEventArgs)
         ' The combo is only written when it differs. Otherwise its handler would set Dock again
         ' while the dock change is still being reported.
-        If cboDockEdge.SelectedIndex = e.DockEdge + 1 Then
-        Else
+        If cboDockEdge.SelectedIndex <> e.DockEdge + 1 Then
             cboDockEdge.SelectedIndex = e.DockEdge + 1
         End If
     End Sub

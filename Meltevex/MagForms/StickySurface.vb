@@ -62,8 +62,8 @@ Partial Public NotInheritable Class StickySurface
     ''' Set only while this is a master: the surfaces moved with it, and the other surfaces used as
     ''' snap targets.
     ''' </summary>
-    Private m_xPlottedSurfaces As ArrayList = Nothing
-    Private m_formerXHooks As ArrayList = Nothing
+    Private m_groupSurfaces As ArrayList = Nothing
+    Private m_ungroupedSurfaces As ArrayList = Nothing
     Private m_activeXHook As StickyHook = Nothing
     Private m_activeYHook As StickyHook = Nothing
     Private m_wrappedForm As Form = Nothing
@@ -184,12 +184,12 @@ Partial Public NotInheritable Class StickySurface
                 m_isMasterSurface = Value
 
                 If (Value) Then
-                    m_xPlottedSurfaces = New ArrayList
-                    m_formerXHooks = New ArrayList
+                    m_groupSurfaces = New ArrayList
+                    m_ungroupedSurfaces = New ArrayList
                     DropNonScreenHooks()
                 Else
-                    m_xPlottedSurfaces = Nothing
-                    m_formerXHooks = Nothing
+                    m_groupSurfaces = Nothing
+                    m_ungroupedSurfaces = Nothing
                     EnsureDefaultHooks()
                 End If
             End If
@@ -267,8 +267,8 @@ Partial Public NotInheritable Class StickySurface
     Public Sub HookTo(ByVal targetSurface As StickySurface, ByVal hookType As StickyHook.HookTypes)
         Dim bExists As Boolean = False
         Dim bXBased As Boolean
-        Dim udtPlotParams As HookGroup
-        Dim udtWorkingArea As Rectangle
+        Dim group As HookGroup
+        Dim contactBounds As Rectangle
         Dim hook As StickyHook = Nothing
 
         If Not m_isScreenSurface Then
@@ -325,11 +325,11 @@ Partial Public NotInheritable Class StickySurface
                                 intY = targetSurface.m_wrappedForm.Location.Y
                             End If
                         End If
-                        udtWorkingArea = New Rectangle(intX, intY, m_wrappedForm.Width, m_wrappedForm.Height)
+                        contactBounds = New Rectangle(intX, intY, m_wrappedForm.Width, m_wrappedForm.Height)
                         ' Only Y is snapped here; X stays at the hook position.
-                        SnapPosition(udtWorkingArea, Nothing, Nothing, Nothing, False, True, False, False, m_isMasterSurface, SnapSide.None, SnapSide.None)
+                        SnapPosition(contactBounds, Nothing, Nothing, Nothing, False, True, False, False, m_isMasterSurface, SnapSide.None, SnapSide.None)
 
-                        intY = udtWorkingArea.Y
+                        intY = contactBounds.Y
                     Else
                         intY = hook.HookY
 
@@ -341,11 +341,11 @@ Partial Public NotInheritable Class StickySurface
                                 intX = targetSurface.m_wrappedForm.Location.X
                             End If
                         End If
-                        udtWorkingArea = New Rectangle(intX, intY, m_wrappedForm.Width, m_wrappedForm.Height)
+                        contactBounds = New Rectangle(intX, intY, m_wrappedForm.Width, m_wrappedForm.Height)
                         ' Only X is snapped here; Y stays at the hook position.
-                        SnapPosition(udtWorkingArea, Nothing, Nothing, Nothing, True, False, False, False, m_isMasterSurface, SnapSide.None, SnapSide.None)
+                        SnapPosition(contactBounds, Nothing, Nothing, Nothing, True, False, False, False, m_isMasterSurface, SnapSide.None, SnapSide.None)
 
-                        intX = udtWorkingArea.X
+                        intX = contactBounds.X
                     End If
 
                     'set our position at the point of contact
@@ -353,11 +353,11 @@ Partial Public NotInheritable Class StickySurface
 
                     ' Hooks are rebuilt at the new location, so every hook found there is
                     ' registered, not just the one to the target.
-                    udtPlotParams = FindXHooks(m_wrappedForm.Bounds, False, Nothing, Nothing)
-                    SetHookAggregate(m_activeXHook, XHooks, XCandidates, udtPlotParams, m_isMasterSurface)
+                    group = FindXHooks(m_wrappedForm.Bounds, False, Nothing, Nothing)
+                    SetHookAggregate(m_activeXHook, XHooks, XCandidates, group, m_isMasterSurface)
 
-                    udtPlotParams = FindYHooks(m_wrappedForm.Bounds, False, Nothing, Nothing)
-                    SetHookAggregate(m_activeYHook, YHooks, YCandidates, udtPlotParams, m_isMasterSurface)
+                    group = FindYHooks(m_wrappedForm.Bounds, False, Nothing, Nothing)
+                    SetHookAggregate(m_activeYHook, YHooks, YCandidates, group, m_isMasterSurface)
 
                     If (m_isMasterSurface) Then DropNonScreenHooks()
                 End If
@@ -507,11 +507,8 @@ Partial Public NotInheritable Class StickySurface
                     ' raises the group, and never for a maximized form.
                     activeState = CShort(&HFFFFL And m.WParam.ToInt32())
                     If activeState <> 0 AndAlso m_wrappedForm.WindowState <> FormWindowState.Maximized Then
-                        Dim posParams As ArrayList
-                        posParams = New ArrayList
                         'bring the whole group to the front
-                        EnumerateHooks(posParams, CType(-1, FormWindowState), True, StickyHook.HookTypes.Float, False)
-                        posParams = Nothing
+                        EnumerateHooks(New ArrayList, CType(-1, FormWindowState), True, StickyHook.HookTypes.Float, False)
                         ' Flags 19 are SWP_NOSIZE, SWP_NOMOVE and SWP_NOACTIVATE with HWND_TOP.
                         ' The form is raised last, so it ends above the neighbours EnumerateHooks
                         ' has just raised.
@@ -521,7 +518,6 @@ Partial Public NotInheritable Class StickySurface
                 ElseIf m_isSticky AndAlso m.Msg = NativeMethods.MessageSysCommand Then
                     'pass minimize, maximize and restore on to the hooked neighbours
                     Dim myState As FormWindowState = CType(-1, FormWindowState)
-                    Dim posParams As ArrayList
 
                     ' EnumerateHooks forwards these commands with lParam -1. Skipping such
                     ' messages stops a neighbour from forwarding a forwarded command again.
@@ -536,14 +532,11 @@ Partial Public NotInheritable Class StickySurface
                         End Select
 
                         If CInt(myState) <> -1 Then
-                            posParams = New ArrayList
-                            EnumerateHooks(posParams, myState, False, StickyHook.HookTypes.Float, False)
-                            posParams = Nothing
+                            EnumerateHooks(New ArrayList, myState, False, StickyHook.HookTypes.Float, False)
                         End If
                     End If
                 ElseIf m_isSticky AndAlso m.Msg = NativeMethods.MessageNcLeftButtonDoubleClick Then
                     Dim state As FormWindowState = CType(-1, FormWindowState)
-                    Dim posParams As ArrayList
 
                     ' Only a double click on the caption (HTCAPTION) toggles the state. A
                     ' minimized form yields no state, and nothing is forwarded.
@@ -557,9 +550,7 @@ Partial Public NotInheritable Class StickySurface
                         End Select
 
                         If CInt(state) <> -1 Then
-                            posParams = New ArrayList
-                            EnumerateHooks(posParams, state, False, StickyHook.HookTypes.Float, False)
-                            posParams = Nothing
+                            EnumerateHooks(New ArrayList, state, False, StickyHook.HookTypes.Float, False)
                         End If
                     End If
                 ElseIf m_isSticky AndAlso m.Msg = NativeMethods.MessageEnterSizeMove Then
@@ -570,22 +561,22 @@ Partial Public NotInheritable Class StickySurface
                     ' measured from here.
                     lastBounds = m_wrappedForm.Bounds
                     If m_isMasterSurface Then
-                        m_xPlottedSurfaces.Clear()
-                        m_formerXHooks.Clear()
+                        m_groupSurfaces.Clear()
+                        m_ungroupedSurfaces.Clear()
                         'collect the surfaces that move along with the master
                         If XHooks.Count <> 0 OrElse YHooks.Count <> 0 Then
-                            EnumerateHooks(m_xPlottedSurfaces, CType(-1, FormWindowState), False, StickyHook.HookTypes.Float, True)
+                            EnumerateHooks(m_groupSurfaces, CType(-1, FormWindowState), False, StickyHook.HookTypes.Float, True)
                             ' EnumerateHooks put the master at index 0, so removing it leaves only
                             ' the surfaces moved with it.
-                            m_xPlottedSurfaces.RemoveAt(0)
+                            m_groupSurfaces.RemoveAt(0)
                         End If
 
                         ' Surfaces outside the group become the snap targets for this move.
                         ' Members drop their active hooks to other forms so they follow the
                         ' master, but keep their screen hooks.
                         For Each surface In m_ownerCollection
-                            If surface IsNot Me AndAlso Not m_xPlottedSurfaces.Contains(surface) Then
-                                m_formerXHooks.Add(surface)
+                            If surface IsNot Me AndAlso Not m_groupSurfaces.Contains(surface) Then
+                                m_ungroupedSurfaces.Add(surface)
                             ElseIf surface IsNot Me Then
                                 surface.DropNonScreenHooks()
                             End If
@@ -684,7 +675,7 @@ Partial Public NotInheritable Class StickySurface
                     If Not isGroupMove Then
                         SnapPosition(bounds, currentMousePosition, lastMousePosition, Nothing, True, True, False, False, isGroupMove, m_xSizingSide, m_ySizingSide)
                     Else
-                        SnapPosition(bounds, currentMousePosition, lastMousePosition, m_formerXHooks, True, True, False, False, isGroupMove, SnapSide.None, SnapSide.None)
+                        SnapPosition(bounds, currentMousePosition, lastMousePosition, m_ungroupedSurfaces, True, True, False, False, isGroupMove, SnapSide.None, SnapSide.None)
                     End If
 
                     If m_moveState = MoveState.Dragging Then
@@ -771,7 +762,7 @@ Partial Public NotInheritable Class StickySurface
                         End If
                     End If
 
-                    If isGroupMove AndAlso m_xPlottedSurfaces.Count <> 0 Then
+                    If isGroupMove AndAlso m_groupSurfaces.Count <> 0 Then
                         snapX = True
                         snapY = True
                         ' The group offset is the master's step since the previous WM_MOVING, not
@@ -781,7 +772,7 @@ Partial Public NotInheritable Class StickySurface
 
                         If snapX OrElse snapY Then
                             'let each surface of the group snap, and move the group by the first snap found
-                            For Each surface In m_xPlottedSurfaces
+                            For Each surface In m_groupSurfaces
                                 If surface.m_wrappedForm.Location.X <= surface.m_screenWorkingArea.Left - m_snapPixels AndAlso
                                    surface.m_wrappedForm.Bounds.Right >= surface.m_screenWorkingArea.Right + m_snapPixels AndAlso
                                    surface.m_wrappedForm.Location.Y <= surface.m_screenWorkingArea.Top - m_snapPixels AndAlso
@@ -792,7 +783,7 @@ Partial Public NotInheritable Class StickySurface
                                 End If
 
                                 surfaceBounds = New Rectangle(surface.m_wrappedForm.Left + deltaX, surface.m_wrappedForm.Top + deltaY, surface.m_wrappedForm.Width, surface.m_wrappedForm.Height)
-                                surface.SnapPosition(surfaceBounds, currentMousePosition, lastMousePosition, m_formerXHooks, snapX, snapY, snappedX, snappedY, True, SnapSide.None, SnapSide.None)
+                                surface.SnapPosition(surfaceBounds, currentMousePosition, lastMousePosition, m_ungroupedSurfaces, snapX, snapY, snappedX, snappedY, True, SnapSide.None, SnapSide.None)
 
                                 ' Only the first member that snaps on an axis sets the group's
                                 ' offset on that axis, and the master shifts by the same amount.
@@ -820,20 +811,20 @@ Partial Public NotInheritable Class StickySurface
                         End If
 
                         If m_fastMovement Then
-                            For Each surface In m_xPlottedSurfaces
+                            For Each surface In m_groupSurfaces
                                 With surface.m_wrappedForm
                                     .Location = New Point(.Location.X + deltaX, .Location.Y + deltaY)
                                 End With
                             Next
                         Else
                             'move the whole group at once
-                            deferHandle = NativeMethods.BeginDeferWindowPos(m_xPlottedSurfaces.Count + 1)
+                            deferHandle = NativeMethods.BeginDeferWindowPos(m_groupSurfaces.Count + 1)
                             ' Flags 533 are SWP_NOSIZE, SWP_NOZORDER, SWP_NOACTIVATE and
                             ' SWP_NOOWNERZORDER, so the windows only move. The count passed to
                             ' BeginDeferWindowPos is one more than the group, to make room for the
                             ' master in the same batch.
                             deferHandle = NativeMethods.DeferWindowPos(deferHandle, m_wrappedForm.Handle.ToInt32(), 0, bounds.X, bounds.Y, 0, 0, NativeMethods.WindowPosMoveOnly)
-                            For Each surface In m_xPlottedSurfaces
+                            For Each surface In m_groupSurfaces
                                 With surface
                                     deferHandle = NativeMethods.DeferWindowPos(deferHandle, .m_wrappedForm.Handle.ToInt32(), 0, .m_wrappedForm.Location.X + deltaX, .m_wrappedForm.Location.Y + deltaY, 0, 0, NativeMethods.WindowPosMoveOnly)
                                 End With
@@ -873,18 +864,18 @@ Partial Public NotInheritable Class StickySurface
                         If Not isGroupMove Then
                             group = FindXHooks(m_wrappedForm.Bounds, False, Nothing, Nothing)
                         ElseIf m_activeXHook IsNot Nothing Then
-                            group = FindXHooks(m_wrappedForm.Bounds, False, m_formerXHooks, m_activeXHook.TargetSurface)
+                            group = FindXHooks(m_wrappedForm.Bounds, False, m_ungroupedSurfaces, m_activeXHook.TargetSurface)
                         Else
-                            group = FindXHooks(m_wrappedForm.Bounds, False, m_formerXHooks, Nothing)
+                            group = FindXHooks(m_wrappedForm.Bounds, False, m_ungroupedSurfaces, Nothing)
                         End If
                         SetHookAggregate(m_activeXHook, XHooks, XCandidates, group, isGroupMove)
 
                         If Not isGroupMove Then
                             group = FindYHooks(m_wrappedForm.Bounds, False, Nothing, Nothing)
                         ElseIf m_activeYHook IsNot Nothing Then
-                            group = FindYHooks(m_wrappedForm.Bounds, False, m_formerXHooks, m_activeYHook.TargetSurface)
+                            group = FindYHooks(m_wrappedForm.Bounds, False, m_ungroupedSurfaces, m_activeYHook.TargetSurface)
                         Else
-                            group = FindYHooks(m_wrappedForm.Bounds, False, m_formerXHooks, Nothing)
+                            group = FindYHooks(m_wrappedForm.Bounds, False, m_ungroupedSurfaces, Nothing)
                         End If
                         SetHookAggregate(m_activeYHook, YHooks, YCandidates, group, isGroupMove)
 
@@ -903,10 +894,10 @@ Partial Public NotInheritable Class StickySurface
 
                         ' Members are re-hooked against the surfaces outside the group, then fall
                         ' back to their first hook on each axis.
-                        If isGroupMove AndAlso m_xPlottedSurfaces.Count <> 0 Then
-                            For Each surface In m_xPlottedSurfaces
+                        If isGroupMove AndAlso m_groupSurfaces.Count <> 0 Then
+                            For Each surface In m_groupSurfaces
                                 surface.UpdateScreenArea(surface.m_wrappedForm.Bounds, False, Nothing)
-                                surface.RefreshHooks(m_formerXHooks)
+                                surface.RefreshHooks(m_ungroupedSurfaces)
                                 surface.EnsureDefaultHooks()
                             Next
                         End If
@@ -1067,23 +1058,23 @@ Partial Public NotInheritable Class StickySurface
         Return False
     End Function
 
-    Private Sub RefreshHooks(ByVal formerHooks As ArrayList)
+    Private Sub RefreshHooks(ByVal targets As ArrayList)
         Dim group As HookGroup
 
-        If formerHooks IsNot Nothing Then
+        If targets IsNot Nothing Then
             If m_activeXHook IsNot Nothing Then
-                group = FindXHooks(m_wrappedForm.Bounds, False, formerHooks, m_activeXHook.TargetSurface)
+                group = FindXHooks(m_wrappedForm.Bounds, False, targets, m_activeXHook.TargetSurface)
             Else
-                group = FindXHooks(m_wrappedForm.Bounds, False, formerHooks, Nothing)
+                group = FindXHooks(m_wrappedForm.Bounds, False, targets, Nothing)
             End If
         End If
         SetHookAggregate(m_activeXHook, XHooks, XCandidates, group, True)
 
-        If formerHooks IsNot Nothing Then
+        If targets IsNot Nothing Then
             If m_activeYHook IsNot Nothing Then
-                group = FindYHooks(m_wrappedForm.Bounds, False, formerHooks, m_activeYHook.TargetSurface)
+                group = FindYHooks(m_wrappedForm.Bounds, False, targets, m_activeYHook.TargetSurface)
             Else
-                group = FindYHooks(m_wrappedForm.Bounds, False, formerHooks, Nothing)
+                group = FindYHooks(m_wrappedForm.Bounds, False, targets, Nothing)
             End If
         End If
         SetHookAggregate(m_activeYHook, YHooks, YCandidates, group, True)
@@ -1313,7 +1304,6 @@ Partial Public NotInheritable Class StickySurface
         Dim surface As StickySurface
         Dim others As New ArrayList
 
-        others.Clear()
         EnumerateHooks(groupSurfaces, CType(-1, FormWindowState), False, StickyHook.HookTypes.Float, False)
         groupSurfaces.Remove(Me)
 
@@ -1481,7 +1471,7 @@ Partial Public NotInheritable Class StickySurface
             YHooks = Nothing
             XCandidates = Nothing
             YCandidates = Nothing
-            m_xPlottedSurfaces = Nothing
+            m_groupSurfaces = Nothing
             m_ownerCollection = Nothing
             m_wrappedForm = Nothing
         End If

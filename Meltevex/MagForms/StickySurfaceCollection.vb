@@ -80,11 +80,8 @@ Namespace MagForms
         Public Sub New()
             ' The screen surface must stay at index 0. OnRemove refuses that index, and
             ' SetProfileLayout uses List(0) as the target of screen hooks.
-            Dim ds As StickySurface = New StickySurface(Me, True, Nothing)
-
             'iCS always add the desktop surface first
-            List.Add(ds)
-            ds = Nothing
+            List.Add(New StickySurface(Me, True, Nothing))
 
             'iCS initialize the serializer
             _serializer = New XmlSerializer(GetType(StickyProfile))
@@ -271,8 +268,6 @@ Namespace MagForms
         '\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\\
 
         Friend Sub SaveProfile(ByVal filename As String, ByVal profile As StickyProfile)
-            ' isScreen is always True, so the test below means "not the screen surface".
-            Dim isScreen As Boolean = True
             Dim e As IEnumerator, xHookEnum As IEnumerator, yHookEnum As IEnumerator
             Dim savedEnum As IEnumerator
 
@@ -336,13 +331,13 @@ Namespace MagForms
 
                 ' Both hook lists are handled the same way. An entry is written once per link,
                 ' whichever side is reached first.
-                If sf.IsScreenSurface <> isScreen Then
+                If Not sf.IsScreenSurface Then
                     'iCS adds left's local hooks
                     xHookEnum = sf.XHooks.GetEnumerator
                     While xHookEnum.MoveNext
                         h = CType(xHookEnum.Current, StickyHook)
 
-                        Dim createNewHook As Boolean = False
+                        Dim alreadySaved As Boolean = False
                         savedEnum = profile.Hooks.GetEnumerator
                         While savedEnum.MoveNext
 
@@ -351,18 +346,18 @@ Namespace MagForms
                             ' A hook A to B of type T is the same link as B to A of FlipHook(T).
                             ' If B's side is already saved, with local key B, remote key A and
                             ' the flipped type, this one is skipped. The match checks both keys
-                            ' and the type. createNewHook True means skip.
+                            ' and the type.
                             If sf.UserKey = subProfile.RemoteSurfaceKey AndAlso _
                                h.TargetSurface.UserKey = subProfile.LocalSurfaceKey AndAlso _
                                StickyHook.FlipHook(h.Type) = subProfile.HookType Then
 
                                 'iCS going to duplicate -- cancel out this entry
-                                createNewHook = True
+                                alreadySaved = True
                                 Exit While
                             End If
                         End While
 
-                        If Not createNewHook Then
+                        If Not alreadySaved Then
                             subProfile = New StickyProfile.ProfileHook
 
                             With subProfile
@@ -395,7 +390,7 @@ Namespace MagForms
                         'iCS master and child. We also want to
                         'iCS exclude if already recorded from local
                         '\\\\\
-                        Dim createNewHook As Boolean = False
+                        Dim alreadySaved As Boolean = False
 
                         savedEnum = profile.Hooks.GetEnumerator
                         While savedEnum.MoveNext
@@ -407,12 +402,12 @@ Namespace MagForms
                                StickyHook.FlipHook(h.Type) = subProfile.HookType Then
 
                                 'iCS going to duplicate -- cancel out this entry
-                                createNewHook = True
+                                alreadySaved = True
                                 Exit While
                             End If
                         End While
 
-                        If Not createNewHook Then
+                        If Not alreadySaved Then
                             subProfile = New StickyProfile.ProfileHook
 
                             With subProfile
@@ -488,8 +483,6 @@ Namespace MagForms
         ''' layouts to be used, even if the layout is changed using the
         ''' UI or programmatically.</remarks>
         Public Sub SetProfileLayout(ByVal profile As StickyProfile)
-            ' isScreen is always True, so the test in step one means "not the screen surface".
-            Dim isScreen As Boolean = True
             Dim e As IEnumerator, profEnum As IEnumerator, hookEnum As IEnumerator
 
             '///////////////////////////////////////
@@ -513,7 +506,7 @@ Namespace MagForms
                 While e.MoveNext
                     surf = CType(e.Current, StickySurface)
 
-                    If surf.IsScreenSurface <> isScreen Then
+                    If Not surf.IsScreenSurface Then
                         found = False
 
                         'iCS we need to find its corresponding stickysurface
@@ -792,7 +785,7 @@ Namespace MagForms
             Try
                 If Not (_disposed) Then
                     'iCS dispose each surface
-                    Dim e As IEnumerator, sfe As StickySurface, se As Exception
+                    Dim e As IEnumerator, sfe As StickySurface
 
                     ' Set before the loop, so a Dispose call made while surfaces are being
                     ' disposed does nothing.
@@ -808,7 +801,6 @@ Namespace MagForms
                             sfe.Dispose()
 
                         Catch e2 As Exception
-                            se = e2
                         End Try
                     End While
 
