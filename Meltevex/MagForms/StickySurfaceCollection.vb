@@ -495,7 +495,7 @@ Namespace MagForms
                 'iCS surface has an ProfileSurface
                 '\\\\\\\\\\\\
 
-                Dim init As New ArrayList
+                Dim unmatched As New ArrayList
                 ' Add throws ArgumentException if two profile entries share a UserKey.
                 Dim surfacesByKey As New Hashtable
 
@@ -528,7 +528,7 @@ Namespace MagForms
 
                         'iCS we found a surface that doesn't have a corresponding ps
                         'iCS so add it to the FIFO list
-                        If Not (found) Then init.Add(surf)
+                        If Not (found) Then unmatched.Add(surf)
 
                     End If
                 End While
@@ -548,12 +548,12 @@ Namespace MagForms
                         If .Surface Is Nothing Then
                             'iCS this surface doesn't exist
                             ' so assign it the first surface with no match
-                            .Surface = CType(init(0), StickySurface)
+                            .Surface = CType(unmatched(0), StickySurface)
 
                             ' The surface takes the profile's key, so hook lookups and later saves
                             ' use it.
                             .Surface.UserKey = .UserKey
-                            init.RemoveAt(0)
+                            unmatched.RemoveAt(0)
                         End If
 
                         With .Surface
@@ -729,7 +729,7 @@ Namespace MagForms
                 End While
 
                 'iCS clean up data
-                init.Clear()
+                unmatched.Clear()
                 surfacesByKey.Clear()
 
             Else
