@@ -196,22 +196,17 @@ Namespace MagForms
 
             'iCS first raise the event to indicate to the master 
             'iCS surface the need to clean up
-            Try
-                ' Raised before Dispose so handlers still see a live surface. List.Remove then
-                ' runs OnRemove, which raises the event and calls Dispose again, so both must
-                ' tolerate a second call. Any exception goes on to the caller, and the surface
-                ' then stays in the list.
-                RaiseEvent SurfaceCollectionChanged(stickySurf, True)
+            ' Raised before Dispose so handlers still see a live surface. List.Remove then runs
+            ' OnRemove, which raises the event and calls Dispose again, so both must tolerate a
+            ' second call. Any exception goes on to the caller, and the surface then stays in the
+            ' list.
+            RaiseEvent SurfaceCollectionChanged(stickySurf, True)
 
-                'iCS dispose the surface
-                stickySurf.Dispose()
+            'iCS dispose the surface
+            stickySurf.Dispose()
 
-                'iCS remove the windows form
-                List.Remove(stickySurf)
-
-            Catch ex As Exception
-                Throw
-            End Try
+            'iCS remove the windows form
+            List.Remove(stickySurf)
         End Sub
 
         ''' <summary>
@@ -769,16 +764,11 @@ Namespace MagForms
             If index = 0 Then Throw New _
                IndexOutOfRangeException("The Screen Surface cannot be manually removed.")
 
-            Try
-                'iCS first raise the event to clean up the surface
-                RaiseEvent SurfaceCollectionChanged(CType(value, StickySurface), True)
+            'iCS first raise the event to clean up the surface
+            RaiseEvent SurfaceCollectionChanged(CType(value, StickySurface), True)
 
-                'iCS release all sub-objects and call the dispose method
-                CType(value, IDisposable).Dispose()
-
-            Catch ex As Exception
-                Throw
-            End Try
+            'iCS release all sub-objects and call the dispose method
+            CType(value, IDisposable).Dispose()
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
